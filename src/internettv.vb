@@ -79,6 +79,10 @@ Public Class internettv
                             ' scan indices 1 to maxchannels, so a row is listed only if its id
                             ' falls in that range.
                             With ChannelArray(Int(ItemArray(0)))
+                                ' Split on "," means a comma inside any field shifts the columns.
+                                ' Fields beyond index 16 are ignored. The last field is read
+                                ' first, so a short row throws before any field is written.
+                                .description = ItemArray(16)
                                 .id = CInt(ItemArray(0))
                                 .channelname = ItemArray(1)
                                 .medialink = ItemArray(2)
@@ -95,9 +99,6 @@ Public Class internettv
                                 .dateupdated = ItemArray(13)
                                 .login = ItemArray(14)
                                 .password = ItemArray(15)
-                                ' Split on "," means a comma inside any field shifts the columns.
-                                ' Fields beyond index 16 are ignored.
-                                .description = ItemArray(16)
                             End With
                         Catch ex As Exception
 
