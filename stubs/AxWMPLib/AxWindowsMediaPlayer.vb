@@ -4,7 +4,6 @@
 
 Namespace WMPLib
     Public Enum WMPPlayState
-        wmppsUndefined
         wmppsStopped
         wmppsPlaying
     End Enum
