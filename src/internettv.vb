@@ -64,7 +64,7 @@ Public Class internettv
                     ' This counts every non-blank line, including rows skipped below.
                     maxchannels += 1
                     Dim ItemArray() As String = Split(textline, ",")
-                    If ItemArray(1) <> "" Then
+                    If UBound(ItemArray) > 0 AndAlso ItemArray(1) <> "" Then
                         ' A row with fewer than 17 fields, or a non-numeric id, throws here and is
                         ' skipped. The logo download comes before the record is stored, so a
                         ' failed download also drops the channel.
@@ -106,6 +106,7 @@ Public Class internettv
                     End If
                 End If
             End While
+            MyStream.Close()
             Me.SoundPlayer.URL = "http://www.channellist.example/content/program/welcome.wav"
 
             ' The player follows the form size, 10 px narrower and 30 px shorter. Resize uses the
@@ -236,6 +237,7 @@ Public Class internettv
                                 ' previous image stays.
                                 If IsInWorkingFolder(ChannelArray(CShort(ItemArray(0))).channelname + ".BMP") Then
                                     Dim MyBitmap As New Bitmap(ChannelArray(CShort(ItemArray(0))).channelname + ".BMP")
+                                    imgLogo.Image.Dispose()
                                     imgLogo.Image = MyBitmap
                                 End If
 
@@ -291,6 +293,7 @@ Public Class internettv
                             Me.InternettvPlayer.URL = ChannelArray(CShort(ItemArray(0))).medialink
                             If IsInWorkingFolder(ChannelArray(CShort(ItemArray(0))).channelname + ".BMP") Then
                                 Dim MyBitmap As New Bitmap(ChannelArray(CShort(ItemArray(0))).channelname + ".BMP")
+                                imgLogo.Image.Dispose()
                                 imgLogo.Image = MyBitmap
                             End If
 
