@@ -22,7 +22,7 @@ Module globals
 
     ' The type of channel this player lists.
     Public theType As String
-    ' The number of lines read from the channel list.
+    ' The number of non-blank lines read from the channel list.
     Public maxchannels As Integer
     ' The channels, indexed by their id.
     Public ChannelArray(Short.MaxValue) As Channel
