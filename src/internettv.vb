@@ -151,7 +151,7 @@ Public Class internettv
     '-----------------------------------------------------------
     Protected Overrides Function ProcessCmdKey(ByRef msg As System.Windows.Forms.Message, ByVal keyData As System.Windows.Forms.Keys) As Boolean
         Dim NOW As Short
-        Dim i, j, k As Short
+        Dim i, j As Short
         Dim found As Boolean
         Try
             ' False means the key is never consumed and still reaches the focused read-only
