@@ -375,7 +375,7 @@ Public Class internettv
         txtkey.Focus()
     End Sub
     '-----------------------------------------------------------
-    Private Sub Panel1_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles pnlGuide.Paint
+    Private Sub pnlGuide_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles pnlGuide.Paint
 
     End Sub
     '-----------------------------------------------------------
