@@ -24,7 +24,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J1_StartOpensTheWindowWithItsGuide()
+    Public Sub StartOpensTheWindowWithItsGuide()
         Assert.Equal("FreeIPTV Internet TV Player - v 1.3", form.Text)
         Assert.True(form.Visible And form.pnlGuide.Visible And form.StatusStrip1.Visible)
         Assert.NotNull(form.BackgroundImage)
@@ -36,7 +36,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J2_LoadListsEachCategoryOfTheTypeOnceAndFetchesTheLogos()
+    Public Sub LoadListsEachCategoryOfTheTypeOnceAndFetchesTheLogos()
         Assert.True(File.Exists("freeiptv.csv"))
         Assert.True(File.Exists("GOAL.BMP") And File.Exists("EARTH.BMP"))
         Assert.False(File.Exists("NOLOGO.BMP"))
@@ -50,7 +50,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J3_ArrowsAndEnterMoveThroughTheGuide()
+    Public Sub ArrowsAndEnterMoveThroughTheGuide()
         Press(Keys.Up)
         Assert.Equal(0, form.lstCategory.SelectedIndex)
         Press(Keys.Down, Keys.Down)
@@ -70,7 +70,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J4_EnterOrRightOnAChannelPlaysItAndCountsTheView()
+    Public Sub EnterOrRightOnAChannelPlaysItAndCountsTheView()
         Press(Keys.Down, Keys.Right, Keys.Right, Keys.Down, Keys.Enter)
         Assert.Equal("http://media.channellist.example/earth.wmv", form.InternettvPlayer.URL)
         Assert.Equal({"EARTH", "Earth Today", "http://earth.example", "Reports from every continent"}, {form.lblChannelName.Text, form.lblLongname.Text, form.lblURL.Text, form.lblDescription.Text})
@@ -83,7 +83,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J5_FTogglesFullscreenOnlyWhilePlaying()
+    Public Sub FTogglesFullscreenOnlyWhilePlaying()
         form.InternettvPlayer.URL = ""
         Press(Keys.F)
         Assert.False(form.InternettvPlayer.fullScreen)
@@ -95,7 +95,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J6_EscapeHidesTheGuideThenStopsAndCloses()
+    Public Sub EscapeHidesTheGuideThenStopsAndCloses()
         Press(Keys.Escape)
         Assert.False(form.pnlGuide.Visible)
         Assert.False(form.IsDisposed)
@@ -105,19 +105,19 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J7_TheStatusBarShowsThePlayersStatus()
+    Public Sub TheStatusBarShowsThePlayersStatus()
         form.InternettvPlayer.URL = ""
         Assert.Equal(form.InternettvPlayer.status, form.ToolStripStatusLabel1.Text)
     End Sub
 
     <Fact>
-    Public Sub J8_ThePlayerFollowsTheFormSize()
+    Public Sub ThePlayerFollowsTheFormSize()
         form.Size = New Drawing.Size(800, 600)
         Assert.Equal(New Drawing.Size(form.Width - 10, form.Height - 30), form.InternettvPlayer.Size)
     End Sub
 
     <Fact>
-    Public Sub J9_ClosingLeavesFullscreenAndClearsTheStream()
+    Public Sub ClosingLeavesFullscreenAndClearsTheStream()
         Press(Keys.F)
         Assert.True(form.InternettvPlayer.fullScreen)
         form.Close()
